@@ -31,6 +31,8 @@ Public Class FileINI
 
     Public sz_inputpath As String
     Public sz_default_rul_filename
+    Public sz_file_init_inputs As String
+    Public sz_file_init_transitions As String
 
     Public Property NameFile() As String
         Get
@@ -73,6 +75,8 @@ Public Class FileINI
             sz_inputpath = clear_ending_bar(sz_inputpath)
 
             sz_default_rul_filename = LeggiIni("RUL", "default", "\default.rul", Me.NameFile)
+            sz_file_init_inputs = LeggiIni("RUL", "init_inputs", "", Me.NameFile)
+            sz_file_init_transitions = LeggiIni("RUL", "init_transitions", "", Me.NameFile)
         Else
             Me.ErrString = "File INI :   " & Me.NameFile & "   not found"
         End If

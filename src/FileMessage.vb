@@ -2,6 +2,13 @@ Public Class FileMessage
     Private mMsg As String()
 
     ''' <summary>
+    ''' One message per line: line n is message n.
+    ''' </summary>
+    Public Sub New(ByVal szNameFile As String)
+        mMsg = System.IO.File.ReadAllLines(szNameFile)
+    End Sub
+
+    ''' <summary>
     ''' An index outside the array shows a message box instead of throwing. A read returns "Error"
     ''' and a write drops the value.
     ''' </summary>

@@ -31,4 +31,17 @@ Module General
 
     Public n_states As Short
     Public n_bits As Short
+
+    Public IniRead As FileINI
+    Public Message As FileMessage
+
+    ''' <summary>
+    ''' Returns the path without one trailing "\" or "/".
+    ''' </summary>
+    Public Function clear_ending_bar(ByVal sz_path As String) As String
+        If sz_path.EndsWith("\") Or sz_path.EndsWith("/") Then
+            Return sz_path.Substring(0, sz_path.Length - 1)
+        End If
+        Return sz_path
+    End Function
 End Module
