@@ -44,7 +44,10 @@ Module L_scale_picture
         Dim dest As Bitmap = New Bitmap(newWd, newHt)
         Dim g As Graphics = Graphics.FromImage(dest)
         g.DrawImage(bm_src, 0, 0, CInt(dest.Width + 1), CInt(dest.Height + 1))
+        g.Dispose()
         PictureBox1.Image = dest
+        bm_src.Dispose()
+        oSrcImage.Dispose()
     End Sub
 
 End Module

@@ -161,7 +161,7 @@ Module M_files
     Private Sub evaluate()
         Dim sz_state As String
         Dim sz_string_to_print As Object
-        Dim i_state, i_input, i_bit, i_atom, i_log_elem As Short
+        Dim i_state, i_input, i_bit, i_atom, i_log_elem As Integer
         ' 21 elements (0 to 20), so n_bits must not exceed 21.
         Dim b_value(20) As Boolean
         Dim b_not As Boolean
@@ -206,7 +206,7 @@ Module M_files
                         b_not = False
                         bit_to_look = OneRule.expression
                         ' The expression is a single bit name, optionally preceded by "NOT ".
-                        If InStr(bit_to_look, "NOT") <> 0 Then
+                        If InStr(bit_to_look, "NOT ") = 1 Then
                             b_not = True
                             bit_to_look = Trim(bit_to_look.Replace("NOT ", ""))
 

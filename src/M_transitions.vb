@@ -107,7 +107,7 @@ Module M_transitions
     Private Sub evaluate_transitions()
         Dim sz_state As String
         Dim sz_string_to_print As Object
-        Dim i_state, i_input, i_bit, i_atom, i_log_elem As Short
+        Dim i_state, i_input, i_bit, i_atom, i_log_elem As Integer
         ' Limits n_bits to 21.
         Dim b_value(20) As Boolean
         Dim b_not As Boolean
@@ -147,7 +147,7 @@ Module M_transitions
                         ' trova la regola corrispondente al bit in esame
                         b_not = False
                         bit_to_look = OneRule.expression
-                        If InStr(bit_to_look, "NOT") <> 0 Then
+                        If InStr(bit_to_look, "NOT ") = 1 Then
                             b_not = True
                             bit_to_look = Trim(bit_to_look.Replace("NOT ", ""))
 

@@ -60,18 +60,33 @@ Public Class ProgramTests
     End Sub
 
     ''' <summary>
-    ''' Bits A (bit 0) and B (bit 1). In S0 the first rule wins over the second; in S1 the rule that
-    ''' stays there ends the search before the ALL_STATES rules; NOPE and GONE are not defined.
+    ''' Bits A (bit 0) and NOTB (bit 1, not negated: NOT needs its space). In S0 the first rule
+    ''' wins over the second; in S1 the rule that stays there ends the search before the ALL_STATES
+    ''' rules; NOPE and GONE are not defined. Both buttons write the same rows.
     ''' </summary>
     <Fact>
     Public Sub The_rules_decide_the_rows()
         Dim sz_rules As String = "$IDX: 1" & vbLf & "$N_STATES: 3" & vbLf & "$N_BITS: 2" & vbLf &
-            "$BIT: 0: A" & vbLf & "$BIT: 1: B" & vbLf & "$STATE: 0: S0" & vbLf & "$STATE: 1: S1" & vbLf &
+            "$BIT: 0: A" & vbLf & "$BIT: 1: NOTB" & vbLf & "$STATE: 0: S0" & vbLf & "$STATE: 1: S1" & vbLf &
             "$STATE: 2: S2" & vbLf & "$EVENT: 0: E0" & vbLf & "$RULES" & vbLf &
-            "S0: A: S1: E0" & vbLf & "S0: A: S2: E0" & vbLf & "S1: B: S1: E0" & vbLf &
-            "ALL_STATES: NOT A: S2: NOPE" & vbLf & "ALL_STATES: B: GONE: E0" & vbLf & "$DO" & vbLf
+            "S0: A: S1: E0" & vbLf & "S0: A: S2: E0" & vbLf & "S1: NOTB: S1: E0" & vbLf &
+            "ALL_STATES: NOT A: S2: NOPE" & vbLf & "ALL_STATES: NOTB: GONE: E0" & vbLf & "$DO" & vbLf
 
-        Assert.Equal({"1;0;0;-1;2", "1;0;1;0;1", "1;0;2;-1;2", "1;0;3;0;1", "1;1;0;-1;2", "1;2;3;0;-1"},
-                     compile(sz_rules, False).Skip(1))
+        For Each b_transitions As Boolean In {False, True}
+            Assert.Equal({"1;0;0;-1;2", "1;0;1;0;1", "1;0;2;-1;2", "1;0;3;0;1", "1;1;0;-1;2", "1;2;3;0;-1"},
+                         compile(sz_rules, b_transitions).Skip(1))
+        Next
+    End Sub
+
+    <Fact>
+    Public Sub Fifteen_bits_give_32768_inputs()
+        Dim sz_rules As String = "$IDX: 3" & vbLf & "$N_STATES: 1" & vbLf & "$N_BITS: 15" & vbLf &
+            String.Concat(Enumerable.Range(0, 15).Select(Function(i) "$BIT: " & i & ": B" & i & vbLf)) &
+            "$STATE: 0: S0" & vbLf & "$EVENT: 0: E0" & vbLf & "$RULES" & vbLf & "ALL_STATES: B14: GONE: E0" & vbLf & "$DO" & vbLf
+
+        For Each b_transitions As Boolean In {False, True}
+            Dim sz_lines() As String = compile(sz_rules, b_transitions)
+            Assert.Equal({"16385", "3;0;16384;0;-1", "3;0;32767;0;-1"}, {sz_lines.Length.ToString, sz_lines(1), sz_lines.Last()})
+        Next
     End Sub
 End Class
