@@ -212,7 +212,7 @@ Module M_files
 
                         End If
                         ' Exact, case-sensitive match; both names were uppercased when read.
-                        i_log_elem = Bits.FindIndex(Function(bittolo) bit_to_look.Equals(bittolo))
+                        i_log_elem = Bits.FindIndex(Function(sz_bit) bit_to_look.Equals(sz_bit))
 
                         If i_log_elem = -1 Then 'did not find element
                             MsgBox("Bit name error - " & bit_to_look & vbCrLf & OneRule.state & " - " & OneRule.expression & " next " & OneRule.next_state, vbCritical, "ERROR - bit " & i_log_elem.ToString & " --  state " & i_state.ToString & " - " & sz_state & " --- input : " & i_input.ToString)
