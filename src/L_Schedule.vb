@@ -30,7 +30,7 @@ Module L_Schedule
         End If
         startInfo.WindowStyle = ProcessWindowStyle.Normal
         ' Throws if the program cannot be found or started.
-        Dim newProcess As Process = Process.Start(startInfo)
+        Process.Start(startInfo)
 
     End Sub
     ''----------------------------------------------------------------------

@@ -43,7 +43,7 @@ Module L_scale_picture
         Dim newWd As Integer = CInt(bm_src.Width * scale)
         Dim dest As Bitmap = New Bitmap(newWd, newHt)
         Dim g As Graphics = Graphics.FromImage(dest)
-        g.DrawImage(bm_src, 0, 0, CInt(dest.Width + 1), CInt(dest.Height + 1))
+        g.DrawImage(bm_src, 0, 0, dest.Width + 1, dest.Height + 1)
         g.Dispose()
         PictureBox1.Image = dest
         bm_src.Dispose()

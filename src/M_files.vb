@@ -123,8 +123,7 @@ Module M_files
         Try
             objWriter = New System.IO.StreamWriter(sz_filename)
 
-            Dim sz_string_to_print As String = sz_init
-            objWriter.WriteLine(sz_string_to_print)
+            objWriter.WriteLine(sz_init)
         Catch ex As Exception
             MsgBox(ex.Message, vbCritical, sz_filename)
         End Try
