@@ -105,7 +105,7 @@ Public Class FileINI
             If szRet.LastIndexOf(";") >= 0 Then
                 szRet = szRet.Substring(0, szRet.LastIndexOf(";"))
             End If
-            szRet = Trim(Replace(szRet, Chr(9), "")) '' replace tab with "" 
+            szRet = Trim(Replace(szRet, vbTab, "")) '' replace tab with "" 
         Else
             szRet = ""
         End If
