@@ -88,13 +88,11 @@ Public Class FileINI
         Dim szRet As String
         Dim dimBuffer As Long
         Dim nRead As Long
-        Dim myLen As Long
 
         ' The buffer holds 255 characters, and longer values come back cut short by the API.
         dimBuffer = 255
         szTmp = New String(" ", dimBuffer)
         nRead = 0
-        myLen = 0
         szRet = ""
 
         nRead = GetPrivateProfileString(szSection, szKey, szDefault, szTmp, dimBuffer, szFile)
